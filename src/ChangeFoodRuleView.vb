@@ -192,6 +192,10 @@ Public Class ChangeFoodRuleView
         'PREPARE TO BIND EACH OF THE COMPONENTS
         ' FOR THE ONE BEING DATA BOUND DIRECTLY TO THE DATASET // DIRECT BINDING OF BS TO DATASET
         bsChangeFoodRule.DataSource = _presenter.ChangeFoodRuleData
+        ' The members are set again after the data source, since a type given as data source
+        ' (as the designer does) can leave them empty.
+        bsChangeFoodRule.DataMember = "cChangeFoodRuleList"
+        bsFoods.DataMember = "cChangeFoodRuleProdContainerList"
 
         ' THIS COMBO IS BOUND TO ITSELF, SO NEED TO SET UP A SELECTED ITEM
         Me.NavigatorControl.DisplayMember = "Name"

@@ -39,7 +39,7 @@ Public Class ModuleController
 #Region " Private Methods "
 
     Private Sub AddServices()
-
+        RegisterEntityTranslators()
     End Sub
 
     Private Sub ExtendMenu()
