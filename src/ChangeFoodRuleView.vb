@@ -58,7 +58,9 @@ Public Class ChangeFoodRuleView
         Get
             Dim foodItem As TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer = Nothing
             If bsFoods IsNot Nothing Then
-                If bsFoods.Current IsNot Nothing Then
+                ' While the food list is being swapped the position can still be -1, and Current
+                ' then fails instead of giving Nothing.
+                If bsFoods.Position >= 0 AndAlso bsFoods.Current IsNot Nothing Then
                     foodItem = CType(bsFoods.Current, TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer)
                 End If
             End If
@@ -411,8 +413,8 @@ Public Class ChangeFoodRuleView
                     dcv.DataSource = ActiveContainers
                 End If
                 ' A selection that is not active is not in the active list, so the first active
-                ' entry is chosen instead.
-                If selectedContainer.Status = "A" Then
+                ' entry is chosen instead; so it is for a new row, with nothing chosen yet.
+                If selectedContainer IsNot Nothing AndAlso selectedContainer.Status = "A" Then
                     dcv.SelectedItem = selectedContainer
                 Else
                     dcv.SelectedIndex = 0
@@ -428,7 +430,7 @@ Public Class ChangeFoodRuleView
                     dcvct.DataSource = ActiveChangeTypeCds
                     ' Same rule as for containers: an inactive change type falls back to the first
                     ' active code.
-                    If selectedcd.Status = "A" Then
+                    If selectedcd IsNot Nothing AndAlso selectedcd.Status = "A" Then
                         dcvct.SelectedItem = selectedcd
                     Else
                         dcvct.SelectedIndex = 0
@@ -500,6 +502,8 @@ Public Class ChangeFoodRuleView
         ' invalid row.
         If Me.grdFoods.RowValid Then
             Me.bsFoods.AddNew()
+            ' The new row is the last; AddNew does not always move to it.
+            Me.bsFoods.Position = Me.bsFoods.Count - 1
             ' The refresh makes CurrentRow point at the row just added, so the FoodItem cell below
             ' belongs to it.
             Me.bsFoods.CurrencyManager.Refresh()

@@ -40,7 +40,7 @@ Public Class OpenScreenTests
 
     <Fact>
     Public Sub WithEbtDeliveryFoodItemsShowCategoryAndSubcategoryNumbersSortedThatWay()
-        Dim view As ChangeFoodRuleView = New ShellHarness(ShellHarness.Data("SystemParameter|System.FoodBenefitDeliveryMethod|EBT")).OpenScreen()
+        Dim view As ChangeFoodRuleView = New ShellHarness(ShellHarness.Data("SystemParameter|", "SystemParameter|System.FoodBenefitDeliveryMethod|EBT")).OpenScreen()
 
         Dim names = ShellHarness.Presenter(view).AllContainers.Select(Function(c) c.FIDc).ToList()
         Assert.Equal("02-001 Milk, whole, gallon", names.First())

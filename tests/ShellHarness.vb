@@ -18,10 +18,10 @@ Public Class ShellHarness
     Public ReadOnly Shell As ShellForm
     Public ReadOnly Messages As MessageListener
 
-    ''' <summary>The sample data, with each record that starts like a replacement swapped for it.</summary>
-    Public Shared Function Data(ParamArray replacements() As String) As SampleData
+    ''' <summary>The sample data, with the record that starts with find replaced.</summary>
+    Public Shared Function Data(Optional ByVal find As String = Nothing, Optional ByVal replacement As String = Nothing) As SampleData
         Return New SampleData(From line In File.ReadAllLines(SampleData.FilePath)
-                              Select If(replacements.FirstOrDefault(Function(r) line.StartsWith(r.Substring(0, r.LastIndexOf("|"c)) & "|")), line))
+                              Select If(find IsNot Nothing AndAlso line.StartsWith(find), replacement, line))
     End Function
 
     Public Sub New(Optional ByVal sampleData As SampleData = Nothing)
@@ -60,6 +60,8 @@ Public Class ShellHarness
     Public Sub Click(ByVal text As String)
         Dim button As Button = FindAll(Of Button)(Shell).FirstOrDefault(Function(b) b.Text.Replace("&", "") = text)
         If button IsNot Nothing Then
+            button.Focus()
+            Application.DoEvents()
             button.PerformClick()
         Else
             FindAll(Of ToolStrip)(Shell).SelectMany(Function(s) s.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text.Replace("&", "") = text).PerformClick()
@@ -67,13 +69,13 @@ Public Class ShellHarness
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Runs the action and answers the message box it shows with the given button.</summary>
+    ''' <summary>Runs the action, answers the message box it shows with the given button and returns its text.</summary>
     Public Shared Function Answering(ByVal answer As String, ByVal action As Action) As String
         Dim shown As String = Nothing
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
-                                       shown = String.Join(" ", FindAll(Of Label)(box).Select(Function(l) l.Text)) & box.Text
+                                       shown = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
                                        timer.Stop()
                                        FindAll(Of Button)(box).First(Function(b) b.Text.Replace("&", "") = answer).PerformClick()
                                    Next

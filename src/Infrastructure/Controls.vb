@@ -12,11 +12,27 @@ Namespace TALMEBEX.Infrastructure.Control
         integer_type
     End Enum
 
+    ''' <summary>A binding that writes back only a value the user changed.</summary>
     Public Class WicBinding
         Inherits Binding
+        Private _shown As Object
 
         Public Sub New(ByVal propertyName As String, ByVal dataSource As Object, ByVal dataMember As String, ByVal formattingEnabled As Boolean)
             MyBase.New(propertyName, dataSource, dataMember, formattingEnabled)
+        End Sub
+
+        Protected Overrides Sub OnFormat(ByVal e As ConvertEventArgs)
+            MyBase.OnFormat(e)
+            _shown = e.Value
+        End Sub
+
+        ''' <summary>The control still shows what was read, so the record keeps its own value.</summary>
+        Protected Overrides Sub OnParse(ByVal e As ConvertEventArgs)
+            If Object.Equals(e.Value, _shown) AndAlso BindingManagerBase.Current IsNot Nothing Then
+                e.Value = BindingManagerBase.GetItemProperties().Find(BindingMemberInfo.BindingField, False).GetValue(BindingManagerBase.Current)
+            Else
+                MyBase.OnParse(e)
+            End If
         End Sub
     End Class
 
@@ -185,17 +201,65 @@ Namespace TALMEBEX.Infrastructure.Control
             Return CType(Rows(index).DataBoundItem, T)
         End Function
 
-        ''' <summary>A combo box cell shows the display text of the list item that holds its value.</summary>
-        Protected Overrides Sub OnCellFormatting(ByVal e As DataGridViewCellFormattingEventArgs)
-            Dim column As DataGridViewComboBoxColumn = TryCast(Columns(e.ColumnIndex), DataGridViewComboBoxColumn)
-            If column IsNot Nothing AndAlso e.RowIndex >= 0 AndAlso column.DataSource IsNot Nothing Then
-                Dim props As PropertyDescriptorCollection = ListBindingHelper.GetListItemProperties(column.DataSource)
-                e.Value = (From item As Object In CType(column.DataSource, IEnumerable)
-                           Where Object.Equals(props.Find(column.ValueMember, False).GetValue(item), e.Value)
-                           Select props.Find(column.DisplayMember, False).GetValue(item)).FirstOrDefault()
-                e.FormattingApplied = True
+        ''' <summary>Combo box and text box columns get the cells below.</summary>
+        Protected Overrides Sub OnColumnAdded(ByVal e As DataGridViewColumnEventArgs)
+            Dim combo As DataGridViewComboBoxColumn = TryCast(e.Column, DataGridViewComboBoxColumn)
+            Dim text As DataGridViewTextBoxColumn = TryCast(e.Column, DataGridViewTextBoxColumn)
+            If combo IsNot Nothing AndAlso Not TypeOf combo.CellTemplate Is ComboBoxCell Then
+                combo.CellTemplate = New ComboBoxCell With {.DropDownWidth = combo.DropDownWidth}
+            ElseIf text IsNot Nothing AndAlso Not TypeOf text.CellTemplate Is TextBoxCell Then
+                text.CellTemplate = New TextBoxCell With {.MaxInputLength = text.MaxInputLength}
             End If
-            MyBase.OnCellFormatting(e)
+            MyBase.OnColumnAdded(e)
+        End Sub
+
+        ''' <summary>
+        ''' Leaves a blank text unparsed, for the screen's validation to see, and sets it as no value;
+        ''' a text or a value set in code (such as 0) is converted to the type of the bound property.
+        ''' </summary>
+        Private Class TextBoxCell
+            Inherits DataGridViewTextBoxCell
+
+            Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
+                If String.IsNullOrWhiteSpace(Convert.ToString(formattedValue)) Then Return formattedValue
+                Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+            End Function
+
+            Protected Overrides Function SetValue(ByVal rowIndex As Integer, ByVal value As Object) As Boolean
+                Dim item As Object = DataGridView.Rows(rowIndex).DataBoundItem
+                If item IsNot Nothing AndAlso TypeOf value Is IConvertible Then
+                    Dim type As Type = TypeDescriptor.GetProperties(item)(OwningColumn.DataPropertyName).PropertyType
+                    value = If(String.IsNullOrWhiteSpace(value.ToString()), Nothing, Convert.ChangeType(value, type))
+                End If
+                Return MyBase.SetValue(rowIndex, value)
+            End Function
+        End Class
+
+        ''' <summary>
+        ''' Shows the display text of the list item that holds the cell's value (nothing when none
+        ''' does), and takes the value of the item chosen in the editor.
+        ''' </summary>
+        Private Class ComboBoxCell
+            Inherits DataGridViewComboBoxCell
+
+            Protected Overrides Function GetFormattedValue(ByVal value As Object, ByVal rowIndex As Integer, ByRef cellStyle As DataGridViewCellStyle, ByVal valueTypeConverter As TypeConverter, ByVal formattedValueTypeConverter As TypeConverter, ByVal context As DataGridViewDataErrorContexts) As Object
+                If DataSource Is Nothing Then Return MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
+                Dim props As PropertyDescriptorCollection = ListBindingHelper.GetListItemProperties(DataSource)
+                Return (From item As Object In CType(DataSource, IEnumerable)
+                        Where Object.Equals(props.Find(ValueMember, False).GetValue(item), value)
+                        Select props.Find(DisplayMember, False).GetValue(item)).FirstOrDefault()
+            End Function
+
+            Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As TypeConverter, ByVal valueTypeConverter As TypeConverter) As Object
+                Dim editor As ComboBox = TryCast(DataGridView.EditingControl, ComboBox)
+                If editor Is Nothing Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+                Return editor.SelectedValue
+            End Function
+        End Class
+
+        ''' <summary>The current cell can be one of a row already removed, with no column: nothing to leave.</summary>
+        Protected Overrides Sub OnCellLeave(ByVal e As DataGridViewCellEventArgs)
+            If e.ColumnIndex >= 0 Then MyBase.OnCellLeave(e)
         End Sub
 
         Protected Overrides Sub OnCellBeginEdit(ByVal e As DataGridViewCellCancelEventArgs)

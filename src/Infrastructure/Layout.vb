@@ -32,6 +32,9 @@ Namespace TALMEBEX.Infrastructure.Layout
             cboNavigator.Location = New Point(145, 3)
             cboNavigator.DropDownStyle = ComboBoxStyle.DropDownList
             AddHandler cboNavigator.SelectedIndexChanged, AddressOf OnComboSelectedIndexChanged
+            ' A record with no name yet (a new one) is listed blank.
+            cboNavigator.FormattingEnabled = True
+            AddHandler cboNavigator.Format, Sub(sender, e) e.Value = If(e.Value Is e.ListItem, String.Empty, e.Value)
             Controls.Add(lblNavigatorLeft)
             Controls.Add(cboNavigator)
             Dim x As Integer = 490
@@ -242,8 +245,9 @@ Namespace TALMEBEX.Infrastructure.Layout
             _enableValidate = True
             MakeReadOnly(False)
             NavigatorControl.BindingSource.AllowNew = True
-            NavigatorControl.BindingSource.AddNew()
+            Dim item As Object = NavigatorControl.BindingSource.AddNew()
             NavigatorControl.BindingSource.EndEdit()
+            NavigatorControl.BindingSource.Position = NavigatorControl.BindingSource.IndexOf(item)
             NavigatorControl.ResetCurrent()
         End Sub
 
