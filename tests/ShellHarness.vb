@@ -91,13 +91,25 @@ Public Class ShellHarness
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is T, {CType(c, T)}, {}).Concat(FindAll(Of T)(c)))
     End Function
 
-    ''' <summary>Keeps the texts last published on the ShowMessages topic.</summary>
+    ''' <summary>Keeps the texts last published on ShowMessages, the status texts and the nodes selected.</summary>
     Public Class MessageListener
         Public Texts As New List(Of String)
+        Public ReadOnly Statuses As New List(Of String)
+        Public ReadOnly SelectedNodes As New List(Of String)
 
         <EventSubscription("ShowMessages")> _
         Public Sub OnShowMessages(ByVal sender As Object, ByVal e As EventArgs(Of ClientList(Of cErrorMessage)))
             Texts = e.Data.Select(Function(m) m.PublicErrorDc).ToList()
+        End Sub
+
+        <EventSubscription("StatusUpdate")> _
+        Public Sub OnStatusUpdate(ByVal sender As Object, ByVal e As EventArgs(Of String))
+            Statuses.Add(e.Data)
+        End Sub
+
+        <EventSubscription("Select Treenode By Name")> _
+        Public Sub OnSelectTreeNodeByName(ByVal sender As Object, ByVal e As EventArgs(Of String))
+            SelectedNodes.Add(e.Data)
         End Sub
     End Class
 End Class

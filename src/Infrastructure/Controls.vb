@@ -262,6 +262,12 @@ Namespace TALMEBEX.Infrastructure.Control
             If e.ColumnIndex >= 0 Then MyBase.OnCellLeave(e)
         End Sub
 
+        ''' <summary>Once the row being edited, or a row before it, is removed, no row is being edited.</summary>
+        Protected Overrides Sub OnRowsRemoved(ByVal e As DataGridViewRowsRemovedEventArgs)
+            If RowEditing >= e.RowIndex Then RowEditing = -1
+            MyBase.OnRowsRemoved(e)
+        End Sub
+
         Protected Overrides Sub OnCellBeginEdit(ByVal e As DataGridViewCellCancelEventArgs)
             MyBase.OnCellBeginEdit(e)
             If Not e.Cancel Then RowEditing = e.RowIndex

@@ -151,6 +151,8 @@ Namespace TALMEBEX.Infrastructure.Layout
             _resetting = True
             Try
                 If cboNavigator.DataSource IsNot BindingSource.List Then cboNavigator.DataSource = BindingSource.List
+                ' The combo's list may not have caught up with a record just removed.
+                CType(cboNavigator.BindingContext(cboNavigator.DataSource), CurrencyManager).Refresh()
                 cboNavigator.SelectedIndex = BindingSource.Position
             Finally
                 _resetting = False
