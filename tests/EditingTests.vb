@@ -93,6 +93,11 @@ Public Class EditingTests
     <Fact>
     Public Sub ChoosingAFoodItemIssuedOtherwiseResetsTheQuantityAndTheEditorFollowsTheIssuanceCode()
         _harness.Click("Edit")
+        ' Opening and leaving the juice row's food item keeps it.
+        _view.grdFoods.CurrentCell = _view.grdFoods.Rows(1).Cells(0)
+        _view.grdFoods.BeginEdit(True)
+        _view.grdFoods.EndEdit()
+        Assert.Equal("Juice, 64 oz", _view.grdFoods.Rows(1).Cells(0).FormattedValue)
         ' Row 0 is cereal (HALF); choosing milk (HUND) resets its quantity of 2 to 0.
         _view.grdFoods.CurrentCell = _view.grdFoods.Rows(0).Cells(0)
         _view.grdFoods.BeginEdit(True)

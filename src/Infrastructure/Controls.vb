@@ -237,10 +237,17 @@ Namespace TALMEBEX.Infrastructure.Control
 
         ''' <summary>
         ''' Shows the display text of the list item that holds the cell's value (nothing when none
-        ''' does), and takes the value of the item chosen in the editor.
+        ''' does); its editor starts on that item, and the cell takes the value of the item chosen.
         ''' </summary>
         Private Class ComboBoxCell
             Inherits DataGridViewComboBoxCell
+
+            Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
+                MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+                Dim editor As ComboBox = CType(DataGridView.EditingControl, ComboBox)
+                editor.SelectedIndex = -1
+                If GetValue(rowIndex) IsNot Nothing Then editor.SelectedValue = GetValue(rowIndex)
+            End Sub
 
             Protected Overrides Function GetFormattedValue(ByVal value As Object, ByVal rowIndex As Integer, ByRef cellStyle As DataGridViewCellStyle, ByVal valueTypeConverter As TypeConverter, ByVal formattedValueTypeConverter As TypeConverter, ByVal context As DataGridViewDataErrorContexts) As Object
                 If DataSource Is Nothing Then Return MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
