@@ -20,19 +20,26 @@ Public Class EditingTests
 
     <Fact>
     Public Sub NextPreviousAndTheComboMoveBetweenRulesAndTheFieldsFollow()
+        Dim combo = ShellHarness.Navigator(_view).cboNavigator
         _harness.Click("Next >")
         Assert.Equal("Infant at 6 months", _view.txtChangeRuleName.Text)
+        Assert.Equal("Infant at 6 months", combo.Text)
         Assert.Equal("Infant - BF Partially Breastfed", _view.cboProfile.Text)
         Assert.Equal("Infant formula, powder 12.5 oz", _view.grdFoods.Rows(1).Cells(0).FormattedValue)
 
-        ShellHarness.Navigator(_view).cboNavigator.SelectedIndex = 2
-        Application.DoEvents()
-        Assert.Equal("Mother stops breastfeeding", _view.txtChangeRuleName.Text)
-        Assert.Equal("Postpartum Woman - BF Minimally Breastfeeding", _view.cboProfile.Text)
+        ' Each Next and Previous leaves the combo on the rule it moved to.
+        For Each buttonAndRule As String() In {New String() {"Next >", "Mother stops breastfeeding"},
+                                               New String() {"< Prev", "Infant at 6 months"},
+                                               New String() {"< Prev", "Cereal for fully breastfed infants"}}
+            _harness.Click(buttonAndRule(0))
+            Assert.Equal(buttonAndRule(1), _view.txtChangeRuleName.Text)
+            Assert.Equal(buttonAndRule(1), combo.Text)
+        Next
 
-        _harness.Click("< Prev")
-        Assert.Equal("Infant at 6 months", _view.CurrentBoundItem.Name)
-        Assert.Equal("Infant at 6 months", ShellHarness.Navigator(_view).cboNavigator.Text)
+        combo.SelectedIndex = 1
+        Application.DoEvents()
+        Assert.Equal("Infant at 6 months", _view.txtChangeRuleName.Text)
+        Assert.Equal("Infant - BF Partially Breastfed", _view.cboProfile.Text)
     End Sub
 
     <Fact>

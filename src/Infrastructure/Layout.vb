@@ -236,10 +236,12 @@ Namespace TALMEBEX.Infrastructure.Layout
 
         Protected Overridable Sub OnMoveNextItemClick()
             NavigatorControl.BindingSource.MoveNext()
+            NavigatorControl.ResetCurrent()
         End Sub
 
         Protected Overridable Sub OnMovePreviousItemClick()
             NavigatorControl.BindingSource.MovePrevious()
+            NavigatorControl.ResetCurrent()
         End Sub
 
         ''' <summary>Unlocks the screen and adds a record; the binding source's AddingNew supplies it.</summary>
