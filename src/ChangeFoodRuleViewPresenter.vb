@@ -381,17 +381,19 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
     ' Translators must be registered before both Translate calls and removed only after the last
     ' one.
     Dim lobjTranslatorlist As List(Of IEntityTranslator) = Me.RegisterTranslators()
-    _changeFoodRuleDatasetEntity = _translator.Translate(Of cChangeFoodRuleDatasetEntity)(objChangeFoodRuleDatasetEntity)
-    _changeFoodRuleDatasetEntity.cChangeFoodRuleList.SortList("Name", ComponentModel.ListSortDirection.Ascending)
-    'set the Fooditemnames
-    Me.PopulateFoodItemNames()
+    Try
+      _changeFoodRuleDatasetEntity = _translator.Translate(Of cChangeFoodRuleDatasetEntity)(objChangeFoodRuleDatasetEntity)
+      _changeFoodRuleDatasetEntity.cChangeFoodRuleList.SortList("Name", ComponentModel.ListSortDirection.Ascending)
+      'set the Fooditemnames
+      Me.PopulateFoodItemNames()
 
-    'Load the Participant Profiles and translate it
-    Dim participantProfiles As TALMEBEX.Services.FoodManagement.BusinessObjects.ParticipantProfilesDatasetEntity = _foodManagementService.GetParticipantProfiles()
-    Me._participantProfileDatasetEntity = _translator.Translate(Of cParticipantProfilesDatasetEntity)(participantProfiles)
-
-    'Remove translators
-    Me.RemoveTranslators(lobjTranslatorlist)
+      'Load the Participant Profiles and translate it
+      Dim participantProfiles As TALMEBEX.Services.FoodManagement.BusinessObjects.ParticipantProfilesDatasetEntity = _foodManagementService.GetParticipantProfiles()
+      Me._participantProfileDatasetEntity = _translator.Translate(Of cParticipantProfilesDatasetEntity)(participantProfiles)
+    Finally
+      'Remove translators
+      Me.RemoveTranslators(lobjTranslatorlist)
+    End Try
 
     'Find the latest mod date and user  
     Me.FindModDateandUser()
@@ -436,20 +438,20 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
       Dim objChangeFoodRuleDatasetEntity As TALMEBEX.Services.FoodManagement.BusinessObjects.ChangeFoodRuleDatasetEntity
       ' Registers the translators needed to translate data from/to the Service Gateway
       Dim lobjTranslatorlist As List(Of IEntityTranslator) = Me.RegisterTranslators
-
-      objChangeFoodRuleDatasetEntity = _foodManagementService.SaveChangeFoodRules(_translator.Translate(Of TALMEBEX.Services.FoodManagement.BusinessObjects.ChangeFoodRuleDatasetEntity)(_changeFoodRuleDatasetEntity))
-
-
-      ' Set the _changeFoodRuleDatasetEntity equal to the response of the save.
-      If objChangeFoodRuleDatasetEntity IsNot Nothing Then
-        _changeFoodRuleDatasetEntity = _translator.Translate(Of cChangeFoodRuleDatasetEntity)(objChangeFoodRuleDatasetEntity)
-      Else
-        _changeFoodRuleDatasetEntity = _translator.Translate(Of cChangeFoodRuleDatasetEntity)(_foodManagementService.GetChangeFoodRules())
-      End If
+      Try
+        objChangeFoodRuleDatasetEntity = _foodManagementService.SaveChangeFoodRules(_translator.Translate(Of TALMEBEX.Services.FoodManagement.BusinessObjects.ChangeFoodRuleDatasetEntity)(_changeFoodRuleDatasetEntity))
 
 
-      'Remove all translators
-      Me.RemoveTranslators(lobjTranslatorlist)
+        ' Set the _changeFoodRuleDatasetEntity equal to the response of the save.
+        If objChangeFoodRuleDatasetEntity IsNot Nothing Then
+          _changeFoodRuleDatasetEntity = _translator.Translate(Of cChangeFoodRuleDatasetEntity)(objChangeFoodRuleDatasetEntity)
+        Else
+          _changeFoodRuleDatasetEntity = _translator.Translate(Of cChangeFoodRuleDatasetEntity)(_foodManagementService.GetChangeFoodRules())
+        End If
+      Finally
+        'Remove all translators
+        Me.RemoveTranslators(lobjTranslatorlist)
+      End Try
 
       'sort
       Me._changeFoodRuleDatasetEntity.cChangeFoodRuleList.SortList("Name", ComponentModel.ListSortDirection.Ascending)
