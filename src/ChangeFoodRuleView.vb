@@ -441,16 +441,14 @@ Public Class ChangeFoodRuleView
 
         If TypeOf Me.grdFoods.EditingControl Is TextBox Then
             If Me.grdFoods.CurrentCell.ColumnIndex = GridColumn.Quantity Then
-                Dim boolIsMilk As Boolean = True
-
                 'remember if quantity number total length should be 6 or 5 or 3 (for all other deliveryTypes)
 
                 If (Not Me.CurrentBoundFood Is Nothing) AndAlso _
                     Not String.IsNullOrEmpty(Me.CurrentBoundFood.DecimalBasedIssuanceCd) AndAlso _
                     (Me.CurrentBoundFood.DecimalBasedIssuanceCd.Trim = "HUND" Or Me.CurrentBoundFood.DecimalBasedIssuanceCd.Trim = "QRTR") Then
 
-                    Me.extBase.SetValueType(CType(Me.grdFoods.EditingControl, TextBox), AcceptedType.number_type)
-                    Me.extBase.SetIntegerLength(CType(Me.grdFoods.EditingControl, TextBox), CByte(3))
+                    Me.extBase.SetValueType(Me.grdFoods.EditingControl, AcceptedType.number_type)
+                    Me.extBase.SetIntegerLength(Me.grdFoods.EditingControl, 3)
                     ' Three integer digits plus a point and two decimals. For example, 123.45 is
                     ' six characters.
                     Me.txtQuantity.MaxInputLength = 6
@@ -459,16 +457,16 @@ Public Class ChangeFoodRuleView
                     Not String.IsNullOrEmpty(Me.CurrentBoundFood.DecimalBasedIssuanceCd) AndAlso _
                     (Me.CurrentBoundFood.DecimalBasedIssuanceCd.Trim = "TENS" Or Me.CurrentBoundFood.DecimalBasedIssuanceCd.Trim = "HALF") Then
 
-                    Me.extBase.SetValueType(CType(Me.grdFoods.EditingControl, TextBox), AcceptedType.number_type)
-                    Me.extBase.SetIntegerLength(CType(Me.grdFoods.EditingControl, TextBox), CByte(3))
+                    Me.extBase.SetValueType(Me.grdFoods.EditingControl, AcceptedType.number_type)
+                    Me.extBase.SetIntegerLength(Me.grdFoods.EditingControl, 3)
                     ' Three integer digits plus a point and one decimal. For example, 123.4 is
                     ' five characters.
                     Me.txtQuantity.MaxInputLength = 5
                     'eg: *.0
                 Else
 
-                    Me.extBase.SetValueType(CType(Me.grdFoods.EditingControl, TextBox), AcceptedType.integer_type)
-                    Me.extBase.SetIntegerLength(CType(Me.grdFoods.EditingControl, TextBox), CByte(3))
+                    Me.extBase.SetValueType(Me.grdFoods.EditingControl, AcceptedType.integer_type)
+                    Me.extBase.SetIntegerLength(Me.grdFoods.EditingControl, 3)
                     ' Whole numbers of up to three digits, for example 123.
                     Me.txtQuantity.MaxInputLength = 3
                     'eg: *
@@ -476,7 +474,7 @@ Public Class ChangeFoodRuleView
                 End If
 
             Else 'not Quantity 
-                Me.extBase.SetValueType(CType(Me.grdFoods.EditingControl, TextBox), AcceptedType.string_type)
+                Me.extBase.SetValueType(Me.grdFoods.EditingControl, AcceptedType.string_type)
             End If
         End If
     End Sub
@@ -534,7 +532,6 @@ Public Class ChangeFoodRuleView
         Dim deleteResult As Boolean = _presenter.ConfirmDeletion(containerText)
 
         If deleteResult Then
-            Dim ds As TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer = CType(Me.grdFoods.CurrentRow.DataBoundItem, TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer)
             Dim deleteCurrentRow As Integer = Me.grdFoods.CurrentCell.RowIndex
             Dim skipDeleteCondition As TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer = CType(Me.bsFoods.Item(deleteCurrentRow), TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer)
 
@@ -597,8 +594,6 @@ Public Class ChangeFoodRuleView
     End Sub
 
     Private Function FoodRowAndModelAreValid(ByVal useEditItem As Boolean) As Boolean
-        Dim boolResult As Boolean
-
         ' CHECK BASIC FOOD ROW FIRST
         If useEditItem Then
             ' The add-row path checks the row still in edit, not the binding source's current
@@ -613,8 +608,7 @@ Public Class ChangeFoodRuleView
         Dim ruleIsvalid As Boolean = _presenter.ValidateRule(Me.CurrentBoundItem, CType(Me.bsChangeFoodRule.List, TALMEBEX.Infrastructure.Interface.BusinessEntities.ClientList(Of TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRule)))
 
         'RETURN RULE AND THEN GRID VALUES
-        Dim boolReturn As Boolean = ruleIsvalid AndAlso gridrowvalid
-        Return boolReturn
+        Return ruleIsvalid AndAlso gridrowvalid
     End Function
 #End Region
 End Class

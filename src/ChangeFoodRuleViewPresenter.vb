@@ -103,8 +103,6 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
 
   Friend ReadOnly Property AllContainers() As ClientList(Of cProdContainerReadOnly)
     Get
-      Dim lngID As Guid
-      Dim lngProdID As Guid
       Dim strCatCode As String
       Dim strSubCatCode As String
       Dim strPrefixID As String
@@ -162,7 +160,6 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
   Friend ReadOnly Property AllActiveContainers() As ClientList(Of cProdContainerReadOnly)
     Get
       If _allActiveContainers Is Nothing Then
-        Dim lobjContainers As ClientList(Of cProdContainerReadOnly) = AllContainers
         ' This is built once from the cached AllContainers, keeping only Status "A".
         Dim lobjActiveContainers As IEnumerable(Of cProdContainerReadOnly) = (From Item As cProdContainerReadOnly In AllContainers
                                                                           Where Item.Status = "A")
@@ -951,7 +948,6 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
 
     For Each translator As IEntityTranslator In translators
       ltranslatorService.RemoveEntityTranslator(translator)
-      translator = Nothing
     Next
   End Sub
 
