@@ -168,13 +168,13 @@ Public Class ChangeFoodRuleView
 
     Protected Overrides Sub OnShown(ByVal e As System.EventArgs)
         ' When no unit access is returned, add, edit and delete are all denied.
-        Dim tempCurrent As TALMEBEX.Infrastructure.Interface.IUnitAccess = _presenter.SetSecurity(Me.ViewName)
+        Dim unitAccess As TALMEBEX.Infrastructure.Interface.IUnitAccess = _presenter.SetSecurity(Me.ViewName)
 
-        ' If tempCurrent vaiable is nothing (Not assigned), set permissions to false
-        If tempCurrent IsNot Nothing Then
-            _canAdd = tempCurrent.CanAdd
-            _canEdit = tempCurrent.CanEdit
-            _canDelete = tempCurrent.CanDelete
+        ' If no unit access is returned, set permissions to false
+        If unitAccess IsNot Nothing Then
+            _canAdd = unitAccess.CanAdd
+            _canEdit = unitAccess.CanEdit
+            _canDelete = unitAccess.CanDelete
         Else
             _canAdd = False
             _canEdit = False
@@ -275,19 +275,19 @@ Public Class ChangeFoodRuleView
 
     Protected Overridable Sub OnCurrentRuleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles bsChangeFoodRule.CurrentChanged
         Dim boolResult As Boolean = False
-        Dim AddRow As Boolean = False
+        Dim isNewRule As Boolean = False
 
         ' Only a new rule is validated when the current item changes. Existing rules go through
         ' the position check below.
         If _enableValidate AndAlso Me._presenter IsNot Nothing AndAlso _
             Me.NavigatorControl.BindingSource IsNot Nothing AndAlso Me.CurrentBoundItem IsNot Nothing AndAlso _
             Me.CurrentBoundItem.isNew Then
-            AddRow = True
+            isNewRule = True
             boolResult = _presenter.ValidateRule(Me.CurrentBoundItem, CType(Me.bsChangeFoodRule.List, TALMEBEX.Infrastructure.Interface.BusinessEntities.ClientList(Of TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRule)))
             Me.NavigatorControl.EnableNavigation = boolResult
         End If
 
-        If AddRow Then
+        If isNewRule Then
             Me.DetermineRowButtonsEnabled(boolResult)
         ElseIf _presenter.RecPosChangeFoodRule <> bsChangeFoodRule.Position Then
             ' A position change that did not come from Next or Previous resyncs the navigator
@@ -398,42 +398,42 @@ Public Class ChangeFoodRuleView
 
         If TypeOf Me.grdFoods.EditingControl Is ComboBox Then
 
-            Dim dcv As ComboBox
+            Dim foodItemCombo As ComboBox
 
             If Me.grdFoods.CurrentCell.ColumnIndex = GridColumn.FoodItem Then
-                dcv = CType(Me.grdFoods.EditingControl, ComboBox)
+                foodItemCombo = CType(Me.grdFoods.EditingControl, ComboBox)
 
-                Dim selectedContainer As TALMEBEX.FoodRuleController.Interface.BusinessEntities.cProdContainerReadOnly = DirectCast(dcv.SelectedItem, TALMEBEX.FoodRuleController.Interface.BusinessEntities.cProdContainerReadOnly)
-                dcv.DisplayMember = "FIDc"
-                dcv.ValueMember = "ID"
+                Dim selectedContainer As TALMEBEX.FoodRuleController.Interface.BusinessEntities.cProdContainerReadOnly = DirectCast(foodItemCombo.SelectedItem, TALMEBEX.FoodRuleController.Interface.BusinessEntities.cProdContainerReadOnly)
+                foodItemCombo.DisplayMember = "FIDc"
+                foodItemCombo.ValueMember = "ID"
                 Dim ActiveContainers As TALMEBEX.Infrastructure.Interface.BusinessEntities.ClientList(Of TALMEBEX.FoodRuleController.Interface.BusinessEntities.cProdContainerReadOnly)
                 ' While editing, the dropdown offers only active containers.
                 ActiveContainers = _presenter.AllActiveContainers
                 If Not ActiveContainers Is Nothing Then
-                    dcv.DataSource = ActiveContainers
+                    foodItemCombo.DataSource = ActiveContainers
                 End If
                 ' A selection that is not active is not in the active list, so the first active
                 ' entry is chosen instead; so it is for a new row, with nothing chosen yet.
                 If selectedContainer IsNot Nothing AndAlso selectedContainer.Status = "A" Then
-                    dcv.SelectedItem = selectedContainer
+                    foodItemCombo.SelectedItem = selectedContainer
                 Else
-                    dcv.SelectedIndex = 0
+                    foodItemCombo.SelectedIndex = 0
                 End If
             ElseIf Me.grdFoods.CurrentCell.ColumnIndex = GridColumn.ChangeType Then
-                Dim dcvct As ComboBox = CType(Me.grdFoods.EditingControl, ComboBox)
-                Dim selectedcd As TALMEBEX.CodeController.Interface.BusinessEntities.cCode = DirectCast(dcvct.SelectedItem, TALMEBEX.CodeController.Interface.BusinessEntities.cCode)
-                dcvct.DisplayMember = "LongDc"
-                dcvct.ValueMember = "AssignedCd"
+                Dim changeTypeCombo As ComboBox = CType(Me.grdFoods.EditingControl, ComboBox)
+                Dim selectedcd As TALMEBEX.CodeController.Interface.BusinessEntities.cCode = DirectCast(changeTypeCombo.SelectedItem, TALMEBEX.CodeController.Interface.BusinessEntities.cCode)
+                changeTypeCombo.DisplayMember = "LongDc"
+                changeTypeCombo.ValueMember = "AssignedCd"
                 Dim ActiveChangeTypeCds As TALMEBEX.Infrastructure.Interface.BusinessEntities.ClientList(Of TALMEBEX.CodeController.Interface.BusinessEntities.cCode)
                 ActiveChangeTypeCds = _presenter.ActiveChangeTypeCodes
                 If Not ActiveChangeTypeCds Is Nothing Then
-                    dcvct.DataSource = ActiveChangeTypeCds
+                    changeTypeCombo.DataSource = ActiveChangeTypeCds
                     ' Same rule as for containers: an inactive change type falls back to the first
                     ' active code.
                     If selectedcd IsNot Nothing AndAlso selectedcd.Status = "A" Then
-                        dcvct.SelectedItem = selectedcd
+                        changeTypeCombo.SelectedItem = selectedcd
                     Else
-                        dcvct.SelectedIndex = 0
+                        changeTypeCombo.SelectedIndex = 0
                     End If
                 End If
             End If
@@ -533,10 +533,10 @@ Public Class ChangeFoodRuleView
 
         If deleteResult Then
             Dim deleteCurrentRow As Integer = Me.grdFoods.CurrentCell.RowIndex
-            Dim skipDeleteCondition As TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer = CType(Me.bsFoods.Item(deleteCurrentRow), TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer)
+            Dim deletedFood As TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer = CType(Me.bsFoods.Item(deleteCurrentRow), TALMEBEX.FoodManagement.ChangeFoodRule.Interface.BusinessEntities.cChangeFoodRuleProdContainer)
 
             ' The row is queued for deletion before it leaves the binding source.
-            CurrentBoundItem.cChangeFoodRuleProdContainerDeletedList.Add(skipDeleteCondition)
+            CurrentBoundItem.cChangeFoodRuleProdContainerDeletedList.Add(deletedFood)
             Me.bsFoods.Remove(Me.grdFoods.CurrentRow.DataBoundItem)
             Me.grdFoods.RowValid = True
             ' After removal, food errors are cleared and the whole rule is validated again,

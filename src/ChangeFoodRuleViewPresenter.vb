@@ -106,7 +106,7 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
       Dim strCatCode As String
       Dim strSubCatCode As String
       Dim strPrefixID As String
-      Dim bRemoveIndicator As Boolean = False
+      Dim bPrefixFound As Boolean = False
       If _allContainers Is Nothing Then
         _allContainers = _foodRulesService.GetContainers(False, True)
         ' For EBT, FIDc on the cached container objects is rewritten in place. This happens only
@@ -130,7 +130,7 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
                     ' prefix. Because the test is strict, an FIDc equal to the bare prefix gets
                     ' prefixed again.
                     If strPrefixID.Length < lobjProdCon.FIDc.Length AndAlso lobjProdCon.FIDc.Substring(0, strPrefixID.Length) = strPrefixID Then
-                      bRemoveIndicator = True
+                      bPrefixFound = True
                     Else
                       lobjProdCon.FIDc = strPrefixID & lobjProdCon.FIDc
                     End If
@@ -142,7 +142,7 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
             Next
             ' Once any container is found already carrying its prefix, no later container is
             ' prefixed, because the indicator is never reset.
-            If bRemoveIndicator Then
+            If bPrefixFound Then
               Exit For
             End If
           Next
@@ -658,12 +658,12 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
 
 
     Dim lobjResult As ValidationResults = Validation.Validate(rule)
-    For Each lobjResult1 As WICValidationResult In lobjResult
+    For Each lobjValidationResult As WICValidationResult In lobjResult
       'Pick up the appropriate error message from DB
-      Dim error1 As cErrorMessage = lobjErrorService.GetErrorMessage(Convert.ToInt32(lobjResult1.Message))
-      error1.PublicErrorDc = String.Format(error1.PublicErrorDc, lobjResult1.Parameters)
-      _strErrorMsgRule.AppendLine(error1.PublicErrorDc)
-      _errorsRule.Add(error1)
+      Dim lobjErrorMessage As cErrorMessage = lobjErrorService.GetErrorMessage(Convert.ToInt32(lobjValidationResult.Message))
+      lobjErrorMessage.PublicErrorDc = String.Format(lobjErrorMessage.PublicErrorDc, lobjValidationResult.Parameters)
+      _strErrorMsgRule.AppendLine(lobjErrorMessage.PublicErrorDc)
+      _errorsRule.Add(lobjErrorMessage)
     Next
 
     'Check the products
@@ -726,12 +726,12 @@ Public WriteOnly Property FoodRuleService() As FoodRuleController.Interface.Serv
     'Run object level validation
     food.StateFoodDeliveryType = StateFoodDeliveryType
     Dim lobjResult As ValidationResults = Validation.Validate(food)
-    For Each lobjResult1 As WICValidationResult In lobjResult
+    For Each lobjValidationResult As WICValidationResult In lobjResult
       'Pick up the appropriate error message from DB
-      Dim error1 As cErrorMessage = lobjErrorService.GetErrorMessage(Convert.ToInt32(lobjResult1.Message))
-      error1.PublicErrorDc = String.Format(error1.PublicErrorDc, lobjResult1.Parameters)
-      _errorsFood.Add(error1)
-      _strErrorMsgFood.AppendLine(error1.PublicErrorDc)
+      Dim lobjErrorMessage As cErrorMessage = lobjErrorService.GetErrorMessage(Convert.ToInt32(lobjValidationResult.Message))
+      lobjErrorMessage.PublicErrorDc = String.Format(lobjErrorMessage.PublicErrorDc, lobjValidationResult.Parameters)
+      _errorsFood.Add(lobjErrorMessage)
+      _strErrorMsgFood.AppendLine(lobjErrorMessage.PublicErrorDc)
     Next
 
     ' This mirrors ValidateRule. Rule errors from the last ValidateRule make this return False
